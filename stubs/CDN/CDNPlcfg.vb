@@ -1,0 +1,18 @@
+' Stand-in for the payroll host's CDNPlcfg COM API: pay component types (CDN.TypWyplata)
+Namespace CDNPlcfg
+    Public Class TypySkladnikow
+        Friend S As CDNBase.AdoSession
+        Default Public ReadOnly Property Item(filter As String) As TypSkladnika
+            Get
+                Dim r = S.R("SELECT * FROM CDN.TypWyplata WHERE " & filter)
+                Return New TypSkladnika With {.ID = r("TWP_TwpId"), .Nazwa = r("TWP_Nazwa") & "", .WchodziDoWyplaty = Not Equals(r("TWP_WchodziDoWyplaty"), 0)}
+            End Get
+        End Property
+    End Class
+
+    Public Class TypSkladnika
+        Public ID As Integer
+        Public WchodziDoWyplaty As Boolean
+        Friend Nazwa As String
+    End Class
+End Namespace

@@ -1,0 +1,17 @@
+' Stand-in for the payroll host's CDNPrac COM API: employees (CDN.PracKod, CDN.Pracidx)
+Namespace CDNPrac
+    Public Class Pracownicy
+        Friend S As CDNBase.AdoSession
+        Default Public ReadOnly Property Item(filter As String) As Pracownik
+            Get
+                Dim r = S.R("SELECT * FROM CDN.PracKod INNER JOIN CDN.Pracidx ON PRA_PraId = PRI_PraId WHERE " & filter)
+                Return New Pracownik With {.ID = r("PRA_PraId"), .Kod = r("PRI_Kod") & "", .NazwiskoImie = r("PRI_Nazwisko") & " " & r("PRI_Imie1")}
+            End Get
+        End Property
+    End Class
+
+    Public Class Pracownik
+        Public ID As Integer
+        Public Kod, NazwiskoImie As String
+    End Class
+End Namespace
