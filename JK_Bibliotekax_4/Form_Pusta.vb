@@ -21,13 +21,13 @@ Public Class Form_Pusta
     Public MyApp_Par_Dodatkowe As New MyApp_Par_Dodatkowe_Class
 
     Private components As System.ComponentModel.IContainer
-    Protected Friend WithEvents SS_Gorny As StatusStrip
-    Protected Friend WithEvents TSCB_Wielofirmowosc As JK_ToolStripComboBox
-    Protected Friend WithEvents TSB_Ustawienia As ToolStripButton
-    Protected Friend WithEvents SS_Dolny As StatusStrip
-    Protected Friend WithEvents TSL_Status As ToolStripStatusLabel
-    Protected Friend WithEvents TS_ProgressBar As ToolStripProgressBar
-    Protected Friend WithEvents _Form_Opcje As Form_Opcje
+    Public WithEvents SS_Gorny As StatusStrip
+    Public WithEvents TSCB_Wielofirmowosc As JK_ToolStripComboBox
+    Public WithEvents TSB_Ustawienia As ToolStripButton
+    Public WithEvents SS_Dolny As StatusStrip
+    Public WithEvents TSL_Status As ToolStripStatusLabel
+    Public WithEvents TS_ProgressBar As ToolStripProgressBar
+    Public WithEvents _Form_Opcje As Form_Opcje
 
     Public Sub New()
         InitializeComponent()
