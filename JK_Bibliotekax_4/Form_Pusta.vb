@@ -31,8 +31,8 @@ Public Class Form_Pusta
 
     Public Sub New()
         InitializeComponent()
-        MyApp_Par_Dodatkowe.AddNew("Operator Optima", "ADMIN", "Optima")
-        MyApp_Par_Dodatkowe.AddNew("Hasło operatora Optima", "", "Optima")
+        MyApp_Par_Dodatkowe.AddNew("Operator programu płacowego", "ADMIN", "Program płacowy")
+        MyApp_Par_Dodatkowe.AddNew("Hasło operatora programu płacowego", "", "Program płacowy")
     End Sub
 
     <System.Diagnostics.DebuggerNonUserCode()>

@@ -51,7 +51,7 @@ Public Module JK_OPT
             Else
                 pFirma = Firmy.Select().First(Function(r) r("Baza").ToString.ToUpper = Connection_Baza.Database.ToUpper)("Firma")
             End If
-            pLogin = pApplication.Login(Rejestr_Odczytaj("Operator Optima", False).ToString, Rejestr_Odczytaj("Hasło operatora Optima", False).ToString, pFirma)
+            pLogin = pApplication.Login(Rejestr_Odczytaj("Operator programu płacowego", False).ToString, Rejestr_Odczytaj("Hasło operatora programu płacowego", False).ToString, pFirma)
             OPT_Application = pApplication
             Return True
         Catch ex As Exception
