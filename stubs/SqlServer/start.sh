@@ -23,8 +23,8 @@ mk() {
   done
 }
 mk cdn_knf_konfiguracja konfiguracja
-mk cdn_firma1 firma firma1
-mk cdn_firma2 firma firma2
+mk cdn_firma1 firma firma1 wyliczenia
+mk cdn_firma2 firma firma2 wyliczenia
 up() { (exec 3<>/dev/tcp/127.0.0.1/$T) 2>/dev/null; }
 if ! up; then
   dotnet build "$D/SqlServer.vbproj" -c Release -v q -nologo >/tmp/jk_sqlserver_build.log 2>&1 || { cat /tmp/jk_sqlserver_build.log; exit 1; }

@@ -14,9 +14,3 @@ INSERT INTO cdn.wyplaty (wpl_wplid,wpl_lplid,wpl_praid,wpl_dataod,wpl_datado,wpl
 INSERT INTO cdn.wypelementy (wpe_wplid,wpe_praid,wpe_twpid,wpe_wartosc) VALUES (1,1,1,6000),(1,1,52,500),(2,2,1,5200),
  (3,1,1,6000),(3,1,52,800),(4,2,1,5200),(4,2,53,300),(5,3,1,4806),(5,3,52,1000),(5,3,55,200),(6,4,1,7350.5),
  (7,5,1,3000),(7,5,52,400),(8,3,1,4806),(9,1,1,6000),(9,1,52,650),(10,2,1,5200);
-UPDATE cdn.wypelementy SET wpe_nazwa = twp_nazwa FROM cdn.typwyplata WHERE twp_twpid = wpe_twpid;
-UPDATE cdn.wypelementy SET wpe_netto = r - round(r * 0.09, 2) - round(r * 0.12, 2)
- FROM (SELECT wpe_wpeid i, wpe_wartosc - round(wpe_wartosc * 0.1371, 2) r FROM cdn.wypelementy) x WHERE wpe_wpeid = i;
-UPDATE cdn.wyplaty SET wpl_brutto = (SELECT sum(wpe_wartosc) FROM cdn.wypelementy WHERE wpe_wplid = wpl_wplid),
- wpl_wartosc = (SELECT sum(wpe_netto) FROM cdn.wypelementy JOIN cdn.typwyplata ON twp_twpid = wpe_twpid
- WHERE wpe_wplid = wpl_wplid AND twp_wchodzidowyplaty = 1);

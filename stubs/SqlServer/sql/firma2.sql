@@ -9,9 +9,3 @@ INSERT INTO cdn.wyplaty (wpl_wplid,wpl_lplid,wpl_praid,wpl_dataod,wpl_datado,wpl
  (4,2,3,'2026-05-01','2026-05-31',0),(5,2,2,'2026-05-01','2026-05-31',1);
 INSERT INTO cdn.wypelementy (wpe_wplid,wpe_praid,wpe_twpid,wpe_wartosc) VALUES (1,1,1,8100),(2,1,1,8100),(2,1,52,1200),
  (3,2,1,4666.66),(3,2,53,350),(4,3,1,3900),(5,2,1,4666.66);
-UPDATE cdn.wypelementy SET wpe_nazwa = twp_nazwa FROM cdn.typwyplata WHERE twp_twpid = wpe_twpid;
-UPDATE cdn.wypelementy SET wpe_netto = r - round(r * 0.09, 2) - round(r * 0.12, 2)
- FROM (SELECT wpe_wpeid i, wpe_wartosc - round(wpe_wartosc * 0.1371, 2) r FROM cdn.wypelementy) x WHERE wpe_wpeid = i;
-UPDATE cdn.wyplaty SET wpl_brutto = (SELECT sum(wpe_wartosc) FROM cdn.wypelementy WHERE wpe_wplid = wpl_wplid),
- wpl_wartosc = (SELECT sum(wpe_netto) FROM cdn.wypelementy JOIN cdn.typwyplata ON twp_twpid = wpe_twpid
- WHERE wpe_wplid = wpl_wplid AND twp_wchodzidowyplaty = 1);
