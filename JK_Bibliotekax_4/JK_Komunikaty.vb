@@ -53,20 +53,22 @@ Public Module JK_Komunikaty
     ''' The status window: one coloured line for each step of a long job.
     ''' </summary>
     Public Form_Status As Form
-    Private RTB_Status As RichTextBox
+    Private LV_Status As ListView
 
     Public Sub Form_Status_Kasuj_Poprzedne_Statusy()
-        If Form_Status IsNot Nothing Then RTB_Status.Clear()
+        If Form_Status IsNot Nothing Then LV_Status.Items.Clear()
     End Sub
 
     ''' <summary>
-    ''' Adds a line and shows the window. A leading #C (error), #P (warning), #S (skipped) or #N (note) colours the line.
+    ''' Adds the text, a line for each of its lines, and shows the window. A leading #C (error), #P (warning),
+    ''' #S (skipped) or #N (note) colours it.
     ''' </summary>
     Public Sub Form_Status_Dodaj_Opis(ByVal pTekst As String, ByVal pBold As Boolean, ByVal pObraz As String, ByVal pModalny As Boolean, ByVal pZapiszDoLogu As Boolean)
         If Form_Status Is Nothing OrElse Form_Status.IsDisposed Then
             Form_Status = New Form With {.Name = "Form_Status", .Text = "Status", .Size = New Size(600, 400), .ShowInTaskbar = False}
-            RTB_Status = New RichTextBox With {.Name = "RTB_Status", .Dock = DockStyle.Fill, .ReadOnly = True}
-            Form_Status.Controls.Add(RTB_Status)
+            LV_Status = New ListView With {.Name = "LV_Status", .Dock = DockStyle.Fill, .View = View.Details, .HeaderStyle = ColumnHeaderStyle.None, .FullRowSelect = True}
+            LV_Status.Columns.Add("", 2000)
+            Form_Status.Controls.Add(LV_Status)
         End If
         Dim pKolor As Color = Color.Black
         Select Case Left(pTekst, 2)
@@ -76,9 +78,9 @@ Public Module JK_Komunikaty
             Case "#N" : pKolor = Color.Blue
         End Select
         If pKolor <> Color.Black Then pTekst = Mid(pTekst, 3)
-        RTB_Status.SelectionStart = RTB_Status.TextLength
-        RTB_Status.SelectionColor = pKolor
-        RTB_Status.AppendText(pTekst & vbLf)
+        For Each pLinia As String In pTekst.Split({vbCrLf, vbLf}, StringSplitOptions.None)
+            LV_Status.Items.Add(New ListViewItem(pLinia) With {.ForeColor = pKolor}).EnsureVisible()
+        Next
         If Not Form_Status.Visible Then Form_Status.Show()
         Application.DoEvents()
     End Sub

@@ -6,6 +6,8 @@ Public Module Pomocnik
     Public Komunikaty As New List(Of String)
     Public Odpowiedz As Action(Of Form)
     Private Zegar As Timer
+    ' Form1 names the flag with My.Application.Info.Version: the version of the process's entry assembly.
+    Public ReadOnly Flaga As String = "Aktualizacja tabeli JK_DorreLor4 [{0}] " & If(Reflection.Assembly.GetEntryAssembly(), GetType(Form1).Assembly).GetName.Version.ToString
 
     Public Sub Ustaw(ByVal pNazwa As String, ByVal pWartosc As String)
         JK_Rejestry.Rejestr_Zapisz(pNazwa, pWartosc, False)
@@ -35,6 +37,8 @@ Public Module Pomocnik
     Public Function Otworz(Optional ByVal pPrzedStartem As Action(Of Form1) = Nothing) As Form1
         Ustaw("Serwer", "localhost") : Ustaw("Baza", "CDN_Firma1") : Ustaw("Użytkownik", "sa") : Ustaw("Hasło", "sa") : Ustaw("Zintegrowane", "Nie")
         Ustaw("Lista dodatków do wyświetlenia rozdzielona średnikiem", "Premia uznaniowa;Dodatek motywacyjny")
+        ' The databases may be newer than the registry: the table is checked at every start.
+        JK_Rejestry.Rejestr_ZapiszPath("Aktualizacje tabel", String.Format(Flaga, "CDN_Firma1"), "Nie", False)
         Odpowiadaj()
         Dim pForm As New Form1
         If pPrzedStartem IsNot Nothing Then pPrzedStartem(pForm)
@@ -70,6 +74,10 @@ Public Module Pomocnik
 
     Public Function Kolumna(ByVal pForm As Form1, ByVal pAlias As String) As List(Of String)
         Return pForm.DGV.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells(pAlias).Value.ToString).ToList
+    End Function
+
+    Public Function Statusy() As List(Of ListViewItem)
+        Return CType(Form_Status.Controls("LV_Status"), ListView).Items.Cast(Of ListViewItem).ToList
     End Function
 
     Public Function Wiersz(ByVal pForm As Form1, ByVal pAkronim As String) As DataGridViewRow

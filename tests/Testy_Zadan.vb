@@ -5,8 +5,6 @@ Imports JK_Bibliotekax_4.JK_Rejestry
 ''' </summary>
 Public Class Testy_Zadan
 
-    ' Form1 names the flag with My.Application.Info.Version: the version of the process's entry assembly.
-    Private Shared ReadOnly Flaga As String = "Aktualizacja tabeli JK_DorreLor4 [{0}] " & If(Reflection.Assembly.GetEntryAssembly(), GetType(Form1).Assembly).GetName.Version.ToString
     Private Const Lista_Dodatkow As String = "Lista dodatków do wyświetlenia rozdzielona średnikiem"
 
     Private Shared Function Pozycje(ByVal pCombo As ComboBox, ByVal pPole As String) As String()
@@ -144,7 +142,7 @@ Public Class Testy_Zadan
         f.Button_Zapisz.PerformClick()
         Assert.Equal({1000D}, pNetto(9))
         Assert.Equal({1234.56D}, pNetto(10))
-        Dim pStatus As String = Form_Status.Controls("RTB_Status").Text
+        Dim pStatus = Statusy.Select(Function(i) i.Text)
         Assert.Contains("Dodaję dodatek: [PREM] Premia uznaniowa.", pStatus)
         Assert.Contains("Przeliczam element dla : [P001] Kowalski Jan", pStatus)
         f.DGV.Refresh()

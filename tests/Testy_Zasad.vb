@@ -105,19 +105,16 @@ Public Class Testy_Zasad
         Wybierz_Plik(f, "kolory.xlsx")
         f._Czy_Wersja_Demo = False
         f.Button_Zapisz.PerformClick()
-        Dim pStatus = CType(Form_Status.Controls("RTB_Status"), RichTextBox)
-        Assert.Contains("Pomijam wypłatę (Nowak Anna) ponieważ oczekiwana kwota netto dodatku jest równa 0.", pStatus.Text)
-        Assert.Contains("Pomijam wypłatę (Kowalski Jan) ponieważ oczekiwana kwota netto dodatku jest równa dodatkowi.", pStatus.Text)
-        Assert.Contains("Pomijam wypłatę (Wiśniewski Piotr) ponieważ oczekiwana kwota netto dodatku jest równa dodatkowi.", pStatus.Text)
-        Assert.DoesNotContain("#S", pStatus.Text)
-        pStatus.Select(pStatus.Text.IndexOf("Pomijam"), 1)
-        Assert.Equal(Color.Gray, pStatus.SelectionColor)
+        Dim pStatus = Statusy.ToDictionary(Function(i) i.Text, Function(i) i.ForeColor)
+        Assert.Equal(Color.Gray, pStatus("Pomijam wypłatę (Nowak Anna) ponieważ oczekiwana kwota netto dodatku jest równa 0."))
+        Assert.Equal(Color.Gray, pStatus("Pomijam wypłatę (Kowalski Jan) ponieważ oczekiwana kwota netto dodatku jest równa dodatkowi."))
+        Assert.True(pStatus.ContainsKey("Pomijam wypłatę (Wiśniewski Piotr) ponieważ oczekiwana kwota netto dodatku jest równa dodatkowi."))
         Assert.Equal({545.35D, 681.69D}, SQL("SELECT WPE_Netto FROM CDN.WypElementy WHERE WPE_TwpId = 52 AND WPE_WplId IN (3, 4, 5) ORDER BY WPE_WplId").Rows.Cast(Of DataRow).Select(Function(r) CDec(r(0))))
         Ustaw("Licencja - liczba pozycji 1", "5")
         f._Licencja_Limit_Pozycji = 5
         f.Button_Zapisz.PerformClick()
         Assert.Contains(Komunikaty, Function(k) k.Contains("Osiągnięto limit pozycji licencji (5)."))
-        Assert.DoesNotContain("Pomijam", pStatus.Text)
+        Assert.DoesNotContain(Statusy, Function(i) i.Text.StartsWith("Pomijam"))
         f.Close()
     End Sub
 
