@@ -13,7 +13,7 @@ End Module
 Class Conn
     Shared ReadOnly U As Text.Encoding = Text.Encoding.Unicode, Coll As Byte() = {9, 4, 208, 0, 52}
     ReadOnly c As TcpClient, s As NetworkStream, o As New IO.MemoryStream
-    Dim ps As Integer = 4096, rs As Integer, mk As Long, db As String, pg As NpgsqlConnection
+    Dim ps As Integer = 4096, mk As Long, db As String, pg As NpgsqlConnection
 
     Sub New(t As TcpClient)
         c = t : c.NoDelay = True : s = c.GetStream()
@@ -41,22 +41,13 @@ Class Conn
             Env(4, ps.ToString(), "4096")
             Done(0, 0, 0) : Send()
             Do
-                rs = 0 : m = Rd(ty) : mk = 0
+                m = Rd(ty) : mk = 0
                 Try
-                    If (rs And 8) > 0 Then Call New NpgsqlCommand("ROLLBACK", pg).ExecuteNonQuery()
                     If ty = 1 Then
                         Dim h = BitConverter.ToInt32(m, 0)
                         Exec(U.GetString(m, h, m.Length - h), New List(Of Object()))
                     ElseIf ty = 3 Then
                         Rpc(m)
-                    ElseIf ty = 14 Then
-                        Dim rq = m(BitConverter.ToInt32(m, 0)), d As Byte() = {8, 1, 0, 0, 0, 0, 0, 0, 0}
-                        Call New NpgsqlCommand(If(rq = 5, "BEGIN", If(rq = 7, "COMMIT", "ROLLBACK")), pg).ExecuteNonQuery()
-                        Tok(227, Sub()
-                                     B(If(rq = 5, 8, rq + 2))
-                                     If rq = 5 Then B(d) : B(0) Else B(0) : B(d)
-                                 End Sub)
-                        Done(0, 0, 0)
                     Else
                         Done(If(ty = 6, 32, 0), 0, 0)
                     End If
@@ -74,7 +65,7 @@ Class Conn
     Function Rd(ByRef ty As Integer) As Byte()
         Dim m As New IO.MemoryStream, h(7) As Byte
         Do
-            s.ReadExactly(h, 0, 8) : ty = h(0) : rs = rs Or h(1)
+            s.ReadExactly(h, 0, 8) : ty = h(0)
             Dim b(h(2) * 256 + h(3) - 9) As Byte
             s.ReadExactly(b, 0, b.Length) : m.Write(b, 0, b.Length)
             If (h(1) And 1) = 1 Then Return m.ToArray()
@@ -184,7 +175,7 @@ Class Conn
                                                         If x.Groups(2).Length = 0 Then Return "''"
                                                         lit.Add(x.Groups(2).Value) : Return "'" & (lit.Count - 1) & "'"
                                                     End Function, RegexOptions.IgnoreCase)
-        Dim sts = Regex.Replace(q, "\bset\s+(nocount|fmtonly|no_browsetable|xact_abort|arithabort|quoted_identifier|ansi_\w+)\s+(on|off)\b", "", RegexOptions.IgnoreCase).Split(";"c).Where(Function(x) x.Trim() <> "").ToList()
+        Dim sts = q.Split(";"c).Where(Function(x) x.Trim() <> "").ToList()
         If sts.Count = 0 Then Done(0, 0, 0)
         For i = 0 To sts.Count - 1
             Dim st = sts(i), more = If(i < sts.Count - 1, 1, 0)
