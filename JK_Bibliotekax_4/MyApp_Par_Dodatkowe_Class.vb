@@ -35,7 +35,7 @@ Public Class Form_Opcje
     Public Sub New()
         BorderStyle = BorderStyle.FixedSingle
         AutoScroll = True
-        Size = New Size(580, 260)
+        Size = New Size(600, 185)
         BackColor = SystemColors.Control
     End Sub
 
