@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Starts Form1 as the program does, against the sample company "Firma Demo 1", and answers its modal windows:
-''' messages are read and confirmed, any other dialog is handed to Odpowiedz.
+''' messages are read and confirmed, any other dialog is handed to Odpowiedz, or closed and noted when none is expected.
 ''' </summary>
 Public Module Pomocnik
     Public Komunikaty As New List(Of String)
@@ -25,6 +25,9 @@ Public Module Pomocnik
                                            pF.DialogResult = DialogResult.OK
                                        ElseIf pF.Modal And Odpowiedz IsNot Nothing Then
                                            Odpowiedz(pF)
+                                       ElseIf pF.Modal Then
+                                           Komunikaty.Add("Nieoczekiwane okno: " & pF.Text)
+                                           pF.DialogResult = DialogResult.Cancel
                                        End If
                                    Next
                                End Sub

@@ -73,6 +73,7 @@ Public Class Testy_Zasad
         Assert.Equal("Firma Demo 1", f.TSCB_Wielofirmowosc.Text)
         Assert.Equal("CDN_Firma1", Connection_Baza.Database)
         Assert.Equal(2, f.DGV.Rows.Count)
+        Assert.Single(Komunikaty)
         f.Close()
     End Sub
 
