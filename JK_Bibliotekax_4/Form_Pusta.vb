@@ -75,16 +75,21 @@ Public Class Form_Pusta
     ''' Adds processed positions to the counter kept in the registry.
     ''' </summary>
     Public Sub JK_Komunikacja_Zapisz_Zmiany_Licencja_Ile_Pozycji_DEMO(ByVal pIle As Integer, ByVal pRodzaj As Integer)
-        Dim pNazwa As String = "Licencja - liczba pozycji " & pRodzaj
-        Rejestr_Zapisz(pNazwa, Val(Rejestr_OdczytajPath_DopiszJakNieMa("", pNazwa, "0")) + pIle, False)
+        Rejestr_Zapisz(Licznik_Pozycji & pRodzaj, Ile_Pozycji(pRodzaj) + pIle, False)
     End Sub
+
+    Private Const Licznik_Pozycji As String = "Licencja - liczba pozycji "
+
+    Private Function Ile_Pozycji(ByVal pRodzaj As Integer) As Integer
+        Return Val(Rejestr_OdczytajPath_DopiszJakNieMa("", Licznik_Pozycji & pRodzaj, "0"))
+    End Function
 
     ''' <summary>
     ''' True when a limited licence has reached its limit of positions; a licence without a limit never has.
     ''' </summary>
     Public Function _Czy_Wersja_Ograniczona_Przekroczona(ByVal pKomunikat As Boolean, ByVal pObiekt As Object) As Boolean
         If _Licencja_Limit_Pozycji <= 0 Then Return False
-        If Val(Rejestr_OdczytajPath_DopiszJakNieMa("", "Licencja - liczba pozycji 1", "0")) < _Licencja_Limit_Pozycji Then Return False
+        If Ile_Pozycji(1) < _Licencja_Limit_Pozycji Then Return False
         If pKomunikat Then JK_Komunikat(_Tlo.Zolte, _Ikona.Ostrzezenie, "Licencja", "Osiągnięto limit pozycji licencji (" & _Licencja_Limit_Pozycji & ").", "",
                                         _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Me)
         Return True

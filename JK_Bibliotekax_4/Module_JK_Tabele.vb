@@ -16,8 +16,8 @@ Public Module Module_JK_Tabele
     Public Sub Tabeal_STAT()
         If Tabela_Utworz("dbo", Baza, "JK_STAT", "[JK_STAT_ID] [int] IDENTITY(1,1) NOT NULL PRIMARY KEY, [JK_STAT_Program] [nvarchar](250), " &
                          "[JK_STAT_Wersja] [nvarchar](50), [JK_STAT_Uzytkownik] [nvarchar](250), [JK_STAT_TS] [datetime]") = -1 Then Exit Sub
-        Zapisz("INSERT INTO dbo.JK_STAT (JK_STAT_Program, JK_STAT_Wersja, JK_STAT_Uzytkownik, JK_STAT_TS) VALUES (@p0, @p1, @p2, @p3)",
-               Application.ProductName, Application.ProductVersion, Environment.UserName, Now)
+        Polecenie("INSERT INTO dbo.JK_STAT (JK_STAT_Program, JK_STAT_Wersja, JK_STAT_Uzytkownik, JK_STAT_TS) VALUES (@p0, @p1, @p2, @p3)", 0,
+                  Application.ProductName, Application.ProductVersion, Environment.UserName, Now).ExecuteNonQuery()
     End Sub
 
     ''' <summary>
@@ -27,17 +27,8 @@ Public Module Module_JK_Tabele
         If Tabela_Utworz("dbo", Baza, "JK_Komunikaty", "[JK_Komunikaty_ID] [int] IDENTITY(1,1) NOT NULL PRIMARY KEY, [JK_Komunikaty_Tekst] [nvarchar](4000), " &
                          "[JK_Komunikaty_Uzytkownik] [nvarchar](250), [JK_Komunikaty_TS] [datetime]") = -1 Then Exit Sub
         If pTekst.Trim = "" Then Exit Sub
-        Zapisz("INSERT INTO dbo.JK_Komunikaty (JK_Komunikaty_Tekst, JK_Komunikaty_Uzytkownik, JK_Komunikaty_TS) VALUES (@p0, @p1, @p2)",
-               pTekst, Environment.UserName, Now)
-    End Sub
-
-    Private Sub Zapisz(ByVal pSQL As String, ByVal ParamArray pParametry() As Object)
-        Using pCmd As New SqlCommand(pSQL, Connection_Baza)
-            For i As Integer = 0 To pParametry.Length - 1
-                pCmd.Parameters.AddWithValue("@p" & i, pParametry(i))
-            Next
-            pCmd.ExecuteNonQuery()
-        End Using
+        Polecenie("INSERT INTO dbo.JK_Komunikaty (JK_Komunikaty_Tekst, JK_Komunikaty_Uzytkownik, JK_Komunikaty_TS) VALUES (@p0, @p1, @p2)", 0,
+                  pTekst, Environment.UserName, Now).ExecuteNonQuery()
     End Sub
 
     Public Function Connection_String() As String

@@ -5,7 +5,7 @@
 ''' </summary>
 Public Module Module_JK_Wspolne_Scripty_SQL
 
-    Private Function Polecenie(ByVal pSQL As String, ByVal pTimeout As Integer, ByVal ParamArray pParametry() As Object) As SqlCommand
+    Friend Function Polecenie(ByVal pSQL As String, ByVal pTimeout As Integer, ByVal ParamArray pParametry() As Object) As SqlCommand
         Dim pCmd As SqlCommand = Tabela_WykonajPolecenie_Baza_Command
         pCmd.Connection = Connection_Baza
         pCmd.CommandText = pSQL
