@@ -21,7 +21,7 @@ Public Module JK_Komunikaty
             .StartPosition = FormStartPosition.CenterScreen, .MaximizeBox = False, .MinimizeBox = False, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink,
             .BackColor = IIf(pTlo = _Tlo.Zolte, Color.LightYellow, Color.FromArgb(255, 210, 150))}
         pFrm.Controls.Add(New PictureBox With {.Image = IIf(pIkona = _Ikona.Error1, SystemIcons.Error, SystemIcons.Warning).ToBitmap, .Location = New Point(12, 12), .Size = New Size(32, 32)})
-        pFrm.Controls.Add(New Label With {.Name = "Label_Tekst", .Text = pTresc, .Location = New Point(56, 12), .AutoSize = True, .MaximumSize = New Size(500, 0)})
+        pFrm.Controls.Add(New Label With {.Name = "Label_Tekst", .Text = pTresc, .Location = New Point(56, 12), .Size = TextRenderer.MeasureText(pTresc, pFrm.Font, New Size(500, 0), TextFormatFlags.WordBreak)})
         pFrm.PerformLayout()
         Dim pX As Integer = 56
         Dim pY As Integer = Math.Max(52, pFrm.Controls("Label_Tekst").Bottom + 16)
