@@ -586,6 +586,7 @@ IIf(IsNothing(ComboBox_Dodatek.SelectedValue), -1, ComboBox_Dodatek.SelectedValu
                                             For Each pItemSkl As CDNWypb.WypSkladnik In pItemElement.Skladniki
                                                 If pItemSkl.Typ.WchodziDoWyplaty = False Then
                                                     Form_Status_Dodaj_Opis("#PWypłata zawiera elementy NIE wpływające na kwotę do wypłaty! Może nie być możliwe dokładne wyliczenie netto dodatku!", False, "", False, False)
+                                                    pWyplataCzyPosiadaElementyNieWplywajaceNaWyplate = True
                                                     Exit For
                                                 End If
                                             Next
@@ -697,7 +698,7 @@ IIf(IsNothing(ComboBox_Dodatek.SelectedValue), -1, ComboBox_Dodatek.SelectedValu
                                     Form_Status_Dodaj_Opis("#CPracownik " & Pracownik.Kod & " nie ma elementu (" & ComboBox_Dodatek.Text & ") wypłaty, naliczonej wypłaty lub wypłata jest zamknięta!" & vbCrLf & vbCrLf & "Blad! => " & ex.Message, False, "", False, False)
                                 End Try
                             Catch ex As Exception
-                                Form_Status_Dodaj_Opis("#CPracownika " & Pracownik.Kod & " nie ma w liście płac!" & vbCrLf & vbCrLf & "Blad! => " & ex.Message, False, "", False, False)
+                                Form_Status_Dodaj_Opis("#CPracownika " & pDd.Cells("PRI_Kod").Value & " nie ma w liście płac!" & vbCrLf & vbCrLf & "Blad! => " & ex.Message, False, "", False, False)
                             End Try
                         Else
                             Form_Status_Dodaj_Opis("#SPomijam wypłatę (" & pDd.Cells("Nazwisko").Value & ") ponieważ oczekiwana kwota netto dodatku jest równa dodatkowi.", False, "", False, False)
@@ -895,6 +896,7 @@ IIf(IsNothing(ComboBox_Dodatek.SelectedValue), -1, ComboBox_Dodatek.SelectedValu
             TS_ProgressBar.Visible = False
             TSL_Status.Visible = True
             TSL_Status.Text = "Błąd wczytywania pliku! " & ex.Message
+            If Not IsNothing(connection) Then connection.Dispose()
             JK_Komunikat(_Tlo.Zolte, _Ikona.Error1, "Błąd", ex.Message, "",
                     _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, Windows.Forms.DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
         End Try
