@@ -70,7 +70,6 @@ Public Class Form1
     End Sub
 
     Function Sprawdz_Tabele_DorreLor4() As Boolean
-        Dim functionReturnValue As Boolean = False
         Dim pText As String = ""
         ' Takes the database name from the connection string, e.g. "Data Source=S;Initial
         ' Catalog=ABC;..." gives "ABC". Mid throws for a start of 0, so the string must contain
@@ -107,8 +106,7 @@ Public Class Form1
         ' them.
         Tabela_WykonajPolecenie("delete from dbo.JK_DorreLor4 where JK_DorreLor4_TS < getdate() - 3", False, 0)
         If Not IsNothing(JK_Form_Aktualizacja_Tabel_Form) Then JK_Form_Aktualizacja_Tabel_Form.Close()
-        functionReturnValue = True
-        Return functionReturnValue
+        Return True
 
     End Function
 
@@ -395,7 +393,6 @@ Public Class Form1
              .SQL_DataColumn_Select = "JK_DorreLor4_Stanowisko",
          .SQL_DataColumn_Alias = "JK_DorreLor4_Stanowisko"})
 
-        pText = ""
         pText = "CDN.Wyplaty  "
         pText += " INNER JOIN CDN.PracKod ON CDN.Wyplaty.WPL_PraId = CDN.PracKod.PRA_PraId  "
         pText += " INNER JOIN CDN.Pracidx ON CDN.PracKod.PRA_PraId = CDN.Pracidx.PRI_PraId  "
@@ -426,26 +423,18 @@ Public Class Form1
         pWhere &= " AND ( JK_DorreLor4_Stanowisko is null or JK_DorreLor4_Stanowisko = '' or JK_DorreLor4_Stanowisko = '" & My.User.Name.Replace("'", "''") & "') "
 
         JKDGV = New JKDGV_Class(DGV, pKolumny, New CheckBox With {.Name = "CheckBox_EditOnGrid", .Checked = False},,,, New CheckBox With {.Name = "CheckBox_AutoSzukanie", .Checked = True}, New Button With {.Name = "Button_Odswiez"}, True,,,,,,,, pText, pWhere)
-        Dim pCol As New Kolumny_Class
-        ' After this assignment pCol is the same object as pKolumny, and the New instance is
-        ' dropped. The same holds for pCol_ and pCol__.
-        pCol = pKolumny
-        pCol.Zmien_Parametry_Kolumny(DGV, "WPE_Wartosc_Brutto", Nothing, Nothing, Nothing, Nothing,
+        pKolumny.Zmien_Parametry_Kolumny(DGV, "WPE_Wartosc_Brutto", Nothing, Nothing, Nothing, Nothing,
                                         "ISNULL ((SELECT SUM(WPE_Wartosc) AS Expr1 FROM CDN.WypElementy AS WypElementy_1 WHERE (WPE_PraId = PRA_PraId) AND (WPE_WplId = WPL_WplId) AND (WPE_TwpId = " &
 IIf(IsNothing(ComboBox_Dodatek.SelectedValue), -1, ComboBox_Dodatek.SelectedValue) &
                                         ")), 0)", Nothing, Nothing, False, Nothing, Nothing)
 
-        Dim pCol_ As New Kolumny_Class
-        pCol_ = pKolumny
-        pCol_.Zmien_Parametry_Kolumny(DGV, "WPE_Wartosc_Netto", Nothing, Nothing, Nothing, Nothing,
+        pKolumny.Zmien_Parametry_Kolumny(DGV, "WPE_Wartosc_Netto", Nothing, Nothing, Nothing, Nothing,
                                         "ISNULL ((SELECT SUM(WPE_Netto) AS Expr1 FROM CDN.WypElementy AS WypElementy_1 WHERE (WPE_PraId = PRA_PraId) AND (WPE_WplId = WPL_WplId) AND (WPE_TwpId = " &
 IIf(IsNothing(ComboBox_Dodatek.SelectedValue), -1, ComboBox_Dodatek.SelectedValue) &
                                         ")), 0)", Nothing, Nothing, False, Nothing, Nothing)
 
 
-        Dim pCol__ As New Kolumny_Class
-        pCol__ = pKolumny
-        pCol__.Zmien_Parametry_Kolumny(DGV, "WPE_Nazwa", Nothing, Nothing, Nothing, Nothing,
+        pKolumny.Zmien_Parametry_Kolumny(DGV, "WPE_Nazwa", Nothing, Nothing, Nothing, Nothing,
                                         "ISNULL ((SELECT TOP (1) WPE_Nazwa FROM CDN.WypElementy AS WypElementy_1 WHERE (WPE_PraId = PRA_PraId) AND (WPE_WplId = WPL_WplId) AND (WPE_TwpId = " &
 IIf(IsNothing(ComboBox_Dodatek.SelectedValue), -1, ComboBox_Dodatek.SelectedValue) &
                                         ")), 'Brak dodatku')", Nothing, Nothing, False, Nothing, Nothing)
@@ -481,10 +470,6 @@ IIf(IsNothing(ComboBox_Dodatek.SelectedValue), -1, ComboBox_Dodatek.SelectedValu
                 Try
                     Dim Application_FK_WZ_Firma As New CDNBase.AdoSession
                     Dim PoliczPodaki As New PoliczPodatki
-                    Dim Application_FK_WZ_Firma_Wyp_Wyplaty As New Wyplata
-                    Dim Application_FK_WZ_Firma_Wyp_WypElementy As New WypElementClass
-                    Dim Application_FK_WZ_Firma_Wyp_WypSkladnik As New WypSkladnik
-                    Dim cnt As Integer = 1
                     For Each pDd As DataGridViewRow In DGV.Rows
                         ' Stops the run once the licence limit is reached. Rows processed so far
                         ' stay saved.
@@ -568,7 +553,6 @@ IIf(IsNothing(ComboBox_Dodatek.SelectedValue), -1, ComboBox_Dodatek.SelectedValu
                                     ' start of the run, not from the payslip after the reset
                                     ' above.
                                     Dim Roznica As Double = (Math.Abs(pDd.Cells("JK_DorreLor4_Kwota").Value - pDd.Cells("WPE_Wartosc_Netto").Value))
-                                    Dim PopWyplata As Double = CDbl(Wyplata.Netto)
 
                                     If Roznica < DopusczalnaOdchylka / 100 And Roznica > DopusczalnaOdchylka / 100 Then
                                         Form_Status_Dodaj_Opis(
@@ -579,7 +563,6 @@ IIf(IsNothing(ComboBox_Dodatek.SelectedValue), -1, ComboBox_Dodatek.SelectedValu
 
                                         Form_Status_Dodaj_Opis("Przeliczam element dla : [" & Pracownik.Kod & "] " & Pracownik.NazwiskoImie, False, "", False, False)
                                         Application.DoEvents()
-                                        Dim PopWyplataNetto As Double = CDbl(Wyplata.Netto)
 
                                         Dim pWyplataCzyPosiadaElementyNieWplywajaceNaWyplate As Boolean = False
                                         For Each pItemElement As WypElementClass In Wyplata.Elementy
@@ -1036,18 +1019,17 @@ IIf(IsNothing(ComboBox_Dodatek.SelectedValue), -1, ComboBox_Dodatek.SelectedValu
         pfrm.Pokaz_Przycisk_OK = True
 
         Lista_Dodatkow = Rejestr_Odczytaj("Lista dodatków do wyświetlenia rozdzielona średnikiem", False).ToString.Trim
-        Dim pFiltr() As String = {}
-        pFiltr = Lista_Dodatkow.Split(";")
+        Dim pFiltr() As String = Lista_Dodatkow.Split(";")
 
         Dim pDT As DataTable = Tabela_Select("TWP_TwpId, TWP_Skrot, TWP_Nazwa,  '[' + TWP_Skrot + '] ' + TWP_Nazwa as Dodatek", "CDN.TypWyplata",
             "TWP_RodzajZrodla = 4 and not TWP_Skrot is null and TWP_Skrot <>'' and TWP_Nieaktywny = 0 ",
             "TWP_Skrot", False, 0)
         Dim pszukaj As String = IIf(Rejestr_Odczytaj("Szukaj w liście dodatków wg:", False).ToString.Trim = "Nazwy", "TWP_Nazwa", "TWP_Skrot")
         For Each pI As DataRow In pDT.Rows
-            Dim pĹabelIV As New ListItem
-            pĹabelIV.Name = pI("Dodatek")
-            pĹabelIV.Value = pI(pszukaj)
-            pfrm.Item_Add(pĹabelIV, pFiltr.Contains(pI(pszukaj)))
+            Dim pListItem As New ListItem
+            pListItem.Name = pI("Dodatek")
+            pListItem.Value = pI(pszukaj)
+            pfrm.Item_Add(pListItem, pFiltr.Contains(pI(pszukaj)))
         Next
 
         If pfrm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
