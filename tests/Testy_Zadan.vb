@@ -12,7 +12,7 @@ Public Class Testy_Zadan
     End Function
 
     <Fact>
-    Public Sub Z01_Start_Laczy_Tworzy_Tabele_Kasuje_Stare_Wiersze_Rejestruje_Ustawienia()
+    Public Sub Start_Laczy_Tworzy_Tabele_Kasuje_Stare_Wiersze_Rejestruje_Ustawienia()
         SQL("DROP TABLE IF EXISTS dbo.JK_DorreLor4")
         Rejestr_ZapiszPath("Aktualizacje tabel", String.Format(Flaga, "CDN_Firma1"), "Nie", False)
         Using pKlucz = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & Application.ProductName)
@@ -40,7 +40,7 @@ Public Class Testy_Zadan
     End Sub
 
     <Fact>
-    Public Sub Z02_Okno_Glowne_Pokazuje_Listy_Dodatki_Wyplaty_I_Komunikaty()
+    Public Sub Okno_Glowne_Pokazuje_Listy_Dodatki_Wyplaty_I_Komunikaty()
         Dim f = Otworz()
         Assert.Equal({"[2026-03-31] EPP/2026/03", "[2026-02-27] EPP/2026/02"}, Pozycje(f.ComboBox_ListyPlac, "NumerPelny"))
         Assert.Equal({"[DOD] Dodatek motywacyjny", "[PREM] Premia uznaniowa"}, Pozycje(f.ComboBox_Dodatek, "Dodatek"))
@@ -55,7 +55,7 @@ Public Class Testy_Zadan
     End Sub
 
     <Fact>
-    Public Sub Z03_Zmiana_Listy_Lub_Dodatku_Wczytuje_Siatke()
+    Public Sub Zmiana_Listy_Lub_Dodatku_Wczytuje_Siatke()
         Dim f = Otworz()
         f.ComboBox_Dodatek.SelectedIndex = 1
         Assert.Equal("Premia uznaniowa", Wiersz(f, "P001").Cells("WPE_Nazwa").Value)
@@ -66,7 +66,7 @@ Public Class Testy_Zadan
     End Sub
 
     <Fact>
-    Public Sub Z04_Odswiez_Zachowuje_Wybor_I_Pokazuje_Zmiany()
+    Public Sub Odswiez_Zachowuje_Wybor_I_Pokazuje_Zmiany()
         Dim f = Otworz()
         f.ComboBox_ListyPlac.SelectedIndex = 1
         SQL("INSERT INTO CDN.WypElementy (WPE_WplId, WPE_PraId, WPE_TwpId, WPE_Nazwa, WPE_Wartosc, WPE_Netto) VALUES (6, 4, 53, 'Dodatek motywacyjny', 100, 68.17)")
@@ -82,7 +82,7 @@ Public Class Testy_Zadan
     End Sub
 
     <Fact>
-    Public Sub Z05_Konfiguracja_Dodatkow_Zapisuje_Liste()
+    Public Sub Konfiguracja_Dodatkow_Zapisuje_Liste()
         Dim f = Otworz()
         Dim pZaznaczone As String() = Nothing
         Odpowiedz = Sub(d)
@@ -100,7 +100,7 @@ Public Class Testy_Zadan
     End Sub
 
     <Fact>
-    Public Sub Z06_Import_Pliku_Zapisuje_Wiersze_I_Wlacza_Przeliczanie()
+    Public Sub Import_Pliku_Zapisuje_Wiersze_I_Wlacza_Przeliczanie()
         Dim f = Otworz()
         Wybierz_Plik(f, "dodatki.xlsx")
         Assert.True(f.Button_Zapisz.Enabled)
@@ -112,7 +112,7 @@ Public Class Testy_Zadan
     End Sub
 
     <Fact>
-    Public Sub Z07_Kolory_Wierszy()
+    Public Sub Kolory_Wierszy()
         Dim f = Otworz()
         f.ComboBox_ListyPlac.SelectedIndex = 1
         f.ComboBox_Dodatek.SelectedIndex = 1
@@ -130,7 +130,7 @@ Public Class Testy_Zadan
     End Sub
 
     <Fact>
-    Public Sub Z08_Przeliczanie_Ustawia_Netto_Dodatku_Na_Kwote_Z_Pliku()
+    Public Sub Przeliczanie_Ustawia_Netto_Dodatku_Na_Kwote_Z_Pliku()
         SQL("DELETE FROM CDN.WypElementy WHERE WPE_WplId = 10 AND WPE_TwpId = 52; UPDATE CDN.WypElementy SET WPE_Wartosc = 650, WPE_Netto = 443.09 WHERE WPE_WplId = 9 AND WPE_TwpId = 52")
         Dim pNetto = Function(pWplId As Integer) SQL("SELECT WPE_Netto FROM CDN.WypElementy WHERE WPE_TwpId = 52 AND WPE_WplId = " & pWplId).Rows.Cast(Of DataRow).Select(Function(r) CDec(r(0))).ToArray
         Dim f = Otworz()
@@ -153,7 +153,7 @@ Public Class Testy_Zadan
     End Sub
 
     <Fact>
-    Public Sub Z09_Zmiana_Firmy_Laczy_Z_Jej_Baza()
+    Public Sub Zmiana_Firmy_Laczy_Z_Jej_Baza()
         SQL("DROP TABLE IF EXISTS dbo.JK_DorreLor4", "CDN_Firma2")
         Rejestr_ZapiszPath("Aktualizacje tabel", String.Format(Flaga, "CDN_Firma2"), "Nie", False)
         Dim f = Otworz()
@@ -172,7 +172,7 @@ Public Class Testy_Zadan
     End Sub
 
     <Fact>
-    Public Sub Z10_Ustawienia_Zmienione_W_Panelu_Czyta_Nastepny_Start()
+    Public Sub Ustawienia_Zmienione_W_Panelu_Czyta_Nastepny_Start()
         Const pFiltr As String = "Filtr SQL (where) ograniczający wyświetlanie list płac (tabela ListyPlac)"
         Dim f = Otworz()
         f.TSB_Ustawienia.PerformClick()
