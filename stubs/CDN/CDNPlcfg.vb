@@ -1,11 +1,11 @@
 ' Stand-in for the payroll host's CDNPlcfg COM API: pay component types (CDN.TypWyplata)
 Namespace CDNPlcfg
     Public Class TypySkladnikow
-        Friend S As CDNBase.AdoSession
+        Friend Sesja As CDNBase.AdoSession
         Default Public ReadOnly Property Item(filter As String) As TypSkladnika
             Get
-                Dim r = S.R("SELECT * FROM CDN.TypWyplata WHERE " & filter)
-                Return New TypSkladnika With {.ID = r("TWP_TwpId"), .Nazwa = r("TWP_Nazwa") & "", .WchodziDoWyplaty = Not Equals(r("TWP_WchodziDoWyplaty"), 0)}
+                Dim pWiersz = Sesja.Pierwszy_Wiersz("SELECT * FROM CDN.TypWyplata WHERE " & filter)
+                Return New TypSkladnika With {.ID = pWiersz("TWP_TwpId"), .Nazwa = pWiersz("TWP_Nazwa") & "", .WchodziDoWyplaty = Not Equals(pWiersz("TWP_WchodziDoWyplaty"), 0)}
             End Get
         End Property
     End Class

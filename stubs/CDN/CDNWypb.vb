@@ -5,11 +5,11 @@ Namespace CDNWypb
     End Class
 
     Public Class ListyPlac
-        Friend S As CDNBase.AdoSession
+        Friend Sesja As CDNBase.AdoSession
         Default Public ReadOnly Property Item(filter As String) As ListaPlac
             Get
-                Dim r = S.R("SELECT * FROM CDN.ListyPlac WHERE " & filter)
-                Return New ListaPlac With {.ID = r("LPL_LplId"), .MiesiacDeklaracji = New Okres With {.MonthYear = Val(r("LPL_RokDek") & "") * 100 + Val(r("LPL_MiesiacDek") & "")}}
+                Dim pWiersz = Sesja.Pierwszy_Wiersz("SELECT * FROM CDN.ListyPlac WHERE " & filter)
+                Return New ListaPlac With {.ID = pWiersz("LPL_LplId"), .MiesiacDeklaracji = New Okres With {.MonthYear = Val(pWiersz("LPL_RokDek") & "") * 100 + Val(pWiersz("LPL_MiesiacDek") & "")}}
             End Get
         End Property
     End Class
@@ -20,20 +20,20 @@ Namespace CDNWypb
     End Class
 
     Public Class Wyplaty
-        Friend S As CDNBase.AdoSession
+        Friend Sesja As CDNBase.AdoSession
         Default Public ReadOnly Property Item(filter As String) As Wyplata
             Get
-                Dim r = S.R("SELECT * FROM CDN.Wyplaty WHERE " & filter)
-                Dim w As New Wyplata With {.ID = r("WPL_WplId"), .PraId = r("WPL_PraId"), .Brutto = r("WPL_Brutto"), .Netto = r("WPL_Wartosc")}
-                w.Okres.Period = r("WPL_DataOd")
-                For Each d As DataRow In S.Q("SELECT * FROM CDN.WypElementy LEFT JOIN CDN.TypWyplata ON WPE_TwpId = TWP_TwpId WHERE WPE_WplId = @p0 ORDER BY WPE_WpeId", w.ID).Rows
-                    Dim e As New WypElementClass With {.ID = d("WPE_WpeId"), .Wyplata = w, .Wartosc = d("WPE_Wartosc"), .Netto = d("WPE_Netto")}
-                    e.Podstawowy.Typ = New CDNPlcfg.TypSkladnika With {.ID = d("WPE_TwpId"), .Nazwa = d("WPE_Nazwa") & "", .WchodziDoWyplaty = Not Equals(d("TWP_WchodziDoWyplaty"), 0)}
-                    e.Stan = e.Sig
-                    w.Elementy.Add(e)
+                Dim pWiersz = Sesja.Pierwszy_Wiersz("SELECT * FROM CDN.Wyplaty WHERE " & filter)
+                Dim pWyplata As New Wyplata With {.ID = pWiersz("WPL_WplId"), .PraId = pWiersz("WPL_PraId"), .Brutto = pWiersz("WPL_Brutto"), .Netto = pWiersz("WPL_Wartosc")}
+                pWyplata.Okres.Period = pWiersz("WPL_DataOd")
+                For Each pWierszElementu As DataRow In Sesja.Zapytanie("SELECT * FROM CDN.WypElementy LEFT JOIN CDN.TypWyplata ON WPE_TwpId = TWP_TwpId WHERE WPE_WplId = @p0 ORDER BY WPE_WpeId", pWyplata.ID).Rows
+                    Dim pElement As New WypElementClass With {.ID = pWierszElementu("WPE_WpeId"), .Wyplata = pWyplata, .Wartosc = pWierszElementu("WPE_Wartosc"), .Netto = pWierszElementu("WPE_Netto")}
+                    pElement.Podstawowy.Typ = New CDNPlcfg.TypSkladnika With {.ID = pWierszElementu("WPE_TwpId"), .Nazwa = pWierszElementu("WPE_Nazwa") & "", .WchodziDoWyplaty = Not Equals(pWierszElementu("TWP_WchodziDoWyplaty"), 0)}
+                    pElement.Stan_Zapisany = pElement.Stan_Biezacy
+                    pWyplata.Elementy.Add(pElement)
                 Next
-                S.Wpl.Add(w)
-                Return w
+                Sesja.Wczytane_Wyplaty.Add(pWyplata)
+                Return pWyplata
             End Get
         End Property
     End Class
@@ -43,14 +43,14 @@ Namespace CDNWypb
         Friend PraId As Integer, Brutto As Decimal
         Public Netto As Decimal
         Public Okres As New Okres
-        Public Elementy As New WypElementy With {.W = Me}
+        Public Elementy As New WypElementy With {.Wyplata = Me}
 
         ' Gross of all elements; net of those whose type counts towards the payout.
         Public Sub PrzeliczWartosc()
             Brutto = 0 : Netto = 0
-            For Each e In Elementy
-                Brutto += e.Wartosc
-                If e.Podstawowy.Typ.WchodziDoWyplaty Then Netto += e.Netto
+            For Each pElement In Elementy
+                Brutto += pElement.Wartosc
+                If pElement.Podstawowy.Typ.WchodziDoWyplaty Then Netto += pElement.Netto
             Next
         End Sub
 
@@ -60,9 +60,9 @@ Namespace CDNWypb
 
     Public Class WypElementy
         Inherits List(Of WypElementClass)
-        Friend W As Wyplata
+        Friend Wyplata As Wyplata
         Public Function AddNew() As WypElementClass
-            AddNew = New WypElementClass With {.Wyplata = W}
+            AddNew = New WypElementClass With {.Wyplata = Wyplata}
             Add(AddNew)
         End Function
     End Class
@@ -71,15 +71,15 @@ Namespace CDNWypb
         Public ID As Integer
         Public Wyplata As Wyplata
         Public Podstawowy As New WypSkladnik
-        Friend Netto As Decimal, Stan As String
-        Dim g As Decimal
+        Friend Netto As Decimal, Stan_Zapisany As String
+        Dim _Wartosc As Decimal
 
         Public Property Wartosc As Decimal
             Get
-                Return g
+                Return _Wartosc
             End Get
-            Set(v As Decimal)
-                g = Math.Round(v, 2, MidpointRounding.AwayFromZero)
+            Set(value As Decimal)
+                _Wartosc = Math.Round(value, 2, MidpointRounding.AwayFromZero)
             End Set
         End Property
 
@@ -89,14 +89,14 @@ Namespace CDNWypb
             End Get
         End Property
 
-        Friend Function Sig() As String
-            Return Podstawowy.Typ.ID & "|" & Podstawowy.Typ.Nazwa & "|" & g & "|" & Netto
+        Friend Function Stan_Biezacy() As String
+            Return Podstawowy.Typ.ID & "|" & Podstawowy.Typ.Nazwa & "|" & _Wartosc & "|" & Netto
         End Function
 
         ' Net from gross: social 13.71%, then health 9% and tax 12% of the rest, each to the grosz.
-        Friend Sub Licz()
-            Dim s = Math.Round(g * 0.1371D, 2, MidpointRounding.AwayFromZero), r = g - s
-            Netto = r - Math.Round(r * 0.09D, 2, MidpointRounding.AwayFromZero) - Math.Round(r * 0.12D, 2, MidpointRounding.AwayFromZero)
+        Friend Sub Przelicz_Netto()
+            Dim pSpoleczne = Math.Round(_Wartosc * 0.1371D, 2, MidpointRounding.AwayFromZero), pReszta = _Wartosc - pSpoleczne
+            Netto = pReszta - Math.Round(pReszta * 0.09D, 2, MidpointRounding.AwayFromZero) - Math.Round(pReszta * 0.12D, 2, MidpointRounding.AwayFromZero)
         End Sub
     End Class
 
@@ -107,19 +107,19 @@ Namespace CDNWypb
     End Class
 
     Public Class PoliczPodatki
-        Friend S As CDNBase.AdoSession
+        Friend Sesja As CDNBase.AdoSession
         Public Pracownik As CDNPrac.Pracownik
         Public MiesiacDeklaracji As Object
         Public ListaPlac As ListaPlac
 
         ' Recomputes the nets of this employee's payslips loaded in the session, and their sums.
         Public Sub Przelicz()
-            For Each w In S.Wpl
-                If w.PraId = Pracownik.ID Then
-                    For Each e In w.Elementy
-                        e.Licz()
+            For Each pWyplata In Sesja.Wczytane_Wyplaty
+                If pWyplata.PraId = Pracownik.ID Then
+                    For Each pElement In pWyplata.Elementy
+                        pElement.Przelicz_Netto()
                     Next
-                    w.PrzeliczWartosc()
+                    pWyplata.PrzeliczWartosc()
                 End If
             Next
         End Sub

@@ -2,8 +2,8 @@
 Namespace Global.System.Data.OleDb
     Public Class OleDbConnection
         Friend Plik As String
-        Public Sub New(s As String)
-            Plik = Text.RegularExpressions.Regex.Match(s, "(?i)Data Source=([^;]*)").Groups(1).Value.Trim
+        Public Sub New(connectionString As String)
+            Plik = Text.RegularExpressions.Regex.Match(connectionString, "(?i)Data Source=([^;]*)").Groups(1).Value.Trim
         End Sub
         Public Sub Open()
             IO.File.OpenRead(Plik).Dispose()
@@ -15,48 +15,48 @@ Namespace Global.System.Data.OleDb
     End Class
 
     Public Class OleDbCommand
-        Friend Sql As String, Con As OleDbConnection
-        Public Sub New(s As String, c As OleDbConnection)
-            Sql = s : Con = c
+        Friend Sql As String, Polaczenie As OleDbConnection
+        Public Sub New(cmdText As String, connection As OleDbConnection)
+            Sql = cmdText : Polaczenie = connection
         End Sub
         Public Sub Dispose()
         End Sub
     End Class
 
     Public Class OleDbDataAdapter
-        Private C As OleDbCommand
-        Public Sub New(c As OleDbCommand)
-            Me.C = c
+        Private Polecenie As OleDbCommand
+        Public Sub New(selectCommand As OleDbCommand)
+            Polecenie = selectCommand
         End Sub
         Public Sub Dispose()
         End Sub
 
         ' HDR=Yes: first row names the columns; IMEX=1: every cell as text (invariant culture)
-        Public Function Fill(t As DataTable) As Integer
-            Dim m = Text.RegularExpressions.Regex.Match(C.Sql, "(?i)^\s*SELECT\s+(TOP\s+(\d+)\s+)?\*\s+FROM\s+\[(.*)\$\]\s*$")
-            Dim ark = m.Groups(3).Value, n = If(m.Groups(2).Success, CInt(m.Groups(2).Value), Integer.MaxValue)
-            Using s = IO.File.OpenRead(C.Con.Plik), r = ExcelDataReader.ExcelReaderFactory.CreateReader(s)
+        Public Function Fill(tabela As DataTable) As Integer
+            Dim pZapytanie = Text.RegularExpressions.Regex.Match(Polecenie.Sql, "(?i)^\s*SELECT\s+(TOP\s+(\d+)\s+)?\*\s+FROM\s+\[(.*)\$\]\s*$")
+            Dim pArkusz = pZapytanie.Groups(3).Value, pLimit = If(pZapytanie.Groups(2).Success, CInt(pZapytanie.Groups(2).Value), Integer.MaxValue)
+            Using pStrumien = IO.File.OpenRead(Polecenie.Polaczenie.Plik), pCzytnik = ExcelDataReader.ExcelReaderFactory.CreateReader(pStrumien)
                 Do
-                    If String.Equals(r.Name, ark, StringComparison.OrdinalIgnoreCase) Then
-                        If r.Read() Then
-                            For i = 0 To r.FieldCount - 1
-                                Dim k = Convert.ToString(r.GetValue(i), Globalization.CultureInfo.InvariantCulture).Trim
-                                t.Columns.Add(If(k = "" OrElse t.Columns.Contains(k), "F" & (i + 1), k), GetType(String))
+                    If String.Equals(pCzytnik.Name, pArkusz, StringComparison.OrdinalIgnoreCase) Then
+                        If pCzytnik.Read() Then
+                            For i = 0 To pCzytnik.FieldCount - 1
+                                Dim pNazwa = Convert.ToString(pCzytnik.GetValue(i), Globalization.CultureInfo.InvariantCulture).Trim
+                                tabela.Columns.Add(If(pNazwa = "" OrElse tabela.Columns.Contains(pNazwa), "F" & (i + 1), pNazwa), GetType(String))
                             Next
-                            Do While t.Rows.Count < n AndAlso r.Read()
-                                Dim w = t.NewRow
-                                For i = 0 To t.Columns.Count - 1
-                                    Dim v = r.GetValue(i)
-                                    If v IsNot Nothing Then w(i) = Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)
+                            Do While tabela.Rows.Count < pLimit AndAlso pCzytnik.Read()
+                                Dim pWiersz = tabela.NewRow
+                                For i = 0 To tabela.Columns.Count - 1
+                                    Dim pWartosc = pCzytnik.GetValue(i)
+                                    If pWartosc IsNot Nothing Then pWiersz(i) = Convert.ToString(pWartosc, Globalization.CultureInfo.InvariantCulture)
                                 Next
-                                t.Rows.Add(w)
+                                tabela.Rows.Add(pWiersz)
                             Loop
                         End If
-                        Return t.Rows.Count
+                        Return tabela.Rows.Count
                     End If
-                Loop While r.NextResult()
+                Loop While pCzytnik.NextResult()
             End Using
-            Throw New Exception("Nie znaleziono arkusza '" & ark & "$' w pliku '" & C.Con.Plik & "' (the database engine could not find the object '" & ark & "$').")
+            Throw New Exception("Nie znaleziono arkusza '" & pArkusz & "$' w pliku '" & Polecenie.Polaczenie.Plik & "' (the database engine could not find the object '" & pArkusz & "$').")
         End Function
     End Class
 End Namespace
